@@ -70,7 +70,7 @@ Public Class SuperPowers
         Return Settings.GetValueString(opt, cat, def)
     End Function
 
-    Private Sub keyDown(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles Me.KeyDown
+    Private Sub keyDown(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles MyBase.KeyDown
         If e.Key = PowersActivate Then
             bSON = Not bSON
             If bSON Then
@@ -201,7 +201,7 @@ Public Class SuperPowers
         End If
     End Sub
 
-    Private Sub keyUp(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles Me.KeyUp
+    Private Sub keyUp(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles MyBase.KeyUp
 
 
         If bSON AndAlso e.Key = hkFusRoDah AndAlso Not Player.Character.isDead AndAlso Not Player.Character.isGettingUp AndAlso Not Player.Character.isGettingIntoAVehicle Then
