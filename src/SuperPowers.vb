@@ -53,7 +53,6 @@ Public Class SuperPowers
         BindKey(Settings.GetValueKey("Burn", "HotKeys", Keys.B), AddressOf Burn)
 
 
-        Player.Model = CType(ReadIniString("Skin Name", "HotKeys", "none"), GTA.Model)
         PedModel = CType(ReadIniString("Skin Name", "HotKeys", "none"), GTA.Model)
 
     End Sub

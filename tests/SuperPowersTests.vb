@@ -49,6 +49,7 @@ Public Class SuperPowersTests
     <Fact>
     Public Sub PowersKeyTurnsThePowersOnWithTheSkinAndOffWithTheSavedOne()
         Dim output = Play(Cop, "press F5", "status", "press F5", "status")
+        Assert.Matches("^created ped#1 PLAYER .*\nloaded", output)
         Assert.Matches("explosion at \(0, 0, 0\)\n.*Powers ON[\s\S]*Powers OFF", output)
         Assert.Matches("^player M_Y_COP .* proofs True,True,True,True,True ", Players(output)(0))
         Assert.Matches("^player PLAYER .* proofs False,False,False,False,False ", Players(output)(1))
