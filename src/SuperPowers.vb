@@ -53,7 +53,7 @@ Public Class SuperPowers
         BindKey(Settings.GetValueKey("Burn", "HotKeys", Keys.B), AddressOf Burn)
 
 
-        PedModel = CType(ReadIniString("Skin Name", "HotKeys", "none"), GTA.Model)
+        PedModel = ReadIniString("Skin Name", "HotKeys", "none")
 
     End Sub
 
@@ -75,7 +75,7 @@ Public Class SuperPowers
             If bSON Then
                 Player.Character.MakeProofTo(True, True, True, True, True)
 
-                Player.Model = CType(ReadIniString("Skin Name", "HotKeys", "none"), GTA.Model)
+                Player.Model = ReadIniString("Skin Name", "HotKeys", "none")
 
                 World.AddExplosion(Player.Character.Position)
                 Msg("Powers ON", 3000)
@@ -124,7 +124,7 @@ Public Class SuperPowers
     Private Sub Powers_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Tick
         If bSON Then
             
-            Player.Model = CType(ReadIniString("Skin Name", "HotKeys", "none"), GTA.Model)
+            Player.Model = ReadIniString("Skin Name", "HotKeys", "none")
             Player.Character.MakeProofTo(True, True, True, True, True)
 
             If Player.Character.Health < 100 Or Player.Character.Armor < 100 Then
@@ -194,7 +194,7 @@ Public Class SuperPowers
         If bSON Then
 
 
-            Dim vehicle As Vehicle = GTA.World.CreateVehicle(CType("NRG900", GTA.Model), Player.Character.Position.Around(0))
+            Dim vehicle As Vehicle = GTA.World.CreateVehicle("NRG900", Player.Character.Position.Around(0))
             vehicle.NoLongerNeeded()
 
         End If
@@ -209,7 +209,6 @@ Public Class SuperPowers
             Dim v As Vehicle = Player.Character.CurrentVehicle
 
             Dim iBaseDist As Double = 15 + force
-            Dim iSecondDist As Double = 0.0#
 
             Dim oList() As GTA.Object
             Dim pList() As Ped
@@ -269,7 +268,7 @@ Public Class SuperPowers
             vList = World.GetVehicles(vecAheadCar + (cam_dir * iBaseDist), iBaseDist)
 
             Dim iHandle As Integer
-            iHandle = [Function].Call(Of Integer)("START_PTFX_ON_PED_BONE", "bang_dusty", Player.Character, 0, 1.0, 0, 0, 0, 0, &H4B5, 1 * force)
+            iHandle = [Function].Call(Of Integer)("START_PTFX_ON_PED_BONE", "bang_dusty", Player.Character, 0, 1.0, 0, 0, 0, 0, &H4B5, force)
 
             effectAlpha = 100
 
@@ -416,7 +415,7 @@ Public Class SuperPowers
     Private Sub general_tick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Tick
 
 
-        If bSON AndAlso Game.isKeyPressed(CType(hkFusRoDah, System.Windows.Forms.Keys)) AndAlso Not Player.Character.isDead AndAlso Not Player.Character.isGettingUp AndAlso Not Player.Character.isGettingIntoAVehicle Then
+        If bSON AndAlso Game.isKeyPressed(hkFusRoDah) AndAlso Not Player.Character.isDead AndAlso Not Player.Character.isGettingUp AndAlso Not Player.Character.isGettingIntoAVehicle Then
 
             If waitTime > 0 Then
                 waitTime -= Interval
@@ -470,7 +469,7 @@ Public Class SuperPowers
             If (effectAlpha > 0.0F) Then
                 e.Graphics.DrawRectangle(CSng(GTA.Game.Resolution.Width / 2), CSng(GTA.Game.Resolution.Height / 2), _
                                          GTA.Game.Resolution.Width, GTA.Game.Resolution.Height, _
-                                         System.Drawing.Color.FromArgb(CInt(effectAlpha), 0, CInt((100 * 1.0F)), CInt((200 * 1.0F))))
+                                         System.Drawing.Color.FromArgb(CInt(effectAlpha), 0, 100, 200))
                 effectAlpha -= 10
             End If
 
