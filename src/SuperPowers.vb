@@ -8,13 +8,13 @@ Imports GTA.Native
 Public Class SuperPowers
     Inherits Script
 
-    Dim bSON As Boolean = False
-    Dim bSON1 As Boolean = False
+    Dim powersOn As Boolean = False
+    Dim fireVehicleOn As Boolean = False
     Dim PowersActivate As Integer
     Dim SavedSkin As SkinTemplate = Player.Skin
     Dim hkActivate As Integer
     Dim hkFusRoDah As Integer
-    Dim FireBike As Integer
+    Dim hkFireVehicle As Integer
     Dim force As Double = 0.5
     Dim effectAlpha As Double = 0
     Dim waitTime As Short = 500
@@ -47,7 +47,7 @@ Public Class SuperPowers
 
         PowersActivate = Settings.GetValueKey("Powers Activate", "HotKeys", Keys.F5)
         hkFusRoDah = Settings.GetValueKey("Super Air", "HotKeys", Keys.J)
-        FireBike = Settings.GetValueKey("Fire Vehicle", "HotKeys", Keys.F12)
+        hkFireVehicle = Settings.GetValueKey("Fire Vehicle", "HotKeys", Keys.F12)
         BindKey(Settings.GetValueKey("Explosion", "HotKeys", Keys.K), AddressOf Explosion)
         BindKey(Settings.GetValueKey("Spawn Bike", "HotKeys", Keys.L), AddressOf SpawnCar)
         BindKey(Settings.GetValueKey("Burn", "HotKeys", Keys.B), AddressOf Burn)
@@ -71,8 +71,8 @@ Public Class SuperPowers
 
     Private Sub keyDown(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles MyBase.KeyDown
         If e.Key = PowersActivate Then
-            bSON = Not bSON
-            If bSON Then
+            powersOn = Not powersOn
+            If powersOn Then
                 Player.Character.MakeProofTo(True, True, True, True, True)
 
                 Player.Model = ReadIniString("Skin Name", "HotKeys", "none")
@@ -86,18 +86,18 @@ Public Class SuperPowers
             End If
         End If
 
-        If bSON AndAlso e.Key = hkFusRoDah AndAlso Not Player.Character.isDead AndAlso Not Player.Character.isGettingUp AndAlso Not Player.Character.isGettingIntoAVehicle Then
+        If powersOn AndAlso e.Key = hkFusRoDah AndAlso Not Player.Character.isDead AndAlso Not Player.Character.isGettingUp AndAlso Not Player.Character.isGettingIntoAVehicle Then
             PlaySound(".\Scripts\SuperPowers\fdr1.wav")
         End If
 
-        If bSON AndAlso e.Key = Keys.Insert Then
+        If powersOn AndAlso e.Key = Keys.Insert Then
             If Group.MemberCount < 3 Then
 
                 Dim ped As Ped = World.CreatePed(PedModel, Player.Character.Position.Around(3), RelationshipGroup.Player)
                 AddToGroup(ped)
             End If
         End If
-        If bSON AndAlso e.Key = Keys.Delete Then
+        If powersOn AndAlso e.Key = Keys.Delete Then
 
             For Each p As Ped In Group
                 p.Weapons.RemoveAll()
@@ -107,9 +107,9 @@ Public Class SuperPowers
             Group.RemoveAllMembers()
         End If
 
-        If bSON AndAlso e.Key = FireBike Then
-            bSON1 = Not bSON1
-            If bSON1 Then
+        If powersOn AndAlso e.Key = hkFireVehicle Then
+            fireVehicleOn = Not fireVehicleOn
+            If fireVehicleOn Then
                 msg("Fire Vehichle ON", 3000)
 
             Else
@@ -122,7 +122,7 @@ Public Class SuperPowers
 
 
     Private Sub Powers_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Tick
-        If bSON Then
+        If powersOn Then
             
             Player.Model = ReadIniString("Skin Name", "HotKeys", "none")
             Player.Character.MakeProofTo(True, True, True, True, True)
@@ -134,15 +134,15 @@ Public Class SuperPowers
                 Player.Character.Armor += 99
             End If
 
-            If bSON AndAlso (Exists(Player.Character.CurrentVehicle)) Then
+            If powersOn AndAlso (Exists(Player.Character.CurrentVehicle)) Then
                 Player.Character.CurrentVehicle.MakeProofTo(True, True, True, True, True)
             End If
 
-            If bSON AndAlso (Exists(Player.Character.CurrentVehicle)) Then
+            If powersOn AndAlso (Exists(Player.Character.CurrentVehicle)) Then
                 Player.Character.CurrentVehicle.CanBeDamaged = False
             End If
 
-            If bSON AndAlso (Exists(Player.Character.CurrentVehicle)) Then
+            If powersOn AndAlso (Exists(Player.Character.CurrentVehicle)) Then
                 Player.Character.CurrentVehicle.CanBeVisiblyDamaged = False
             End If
 
@@ -178,7 +178,7 @@ Public Class SuperPowers
 
     Private Sub Explosion()
 
-        If bSON = True Then
+        If powersOn = True Then
 
             World.AddExplosion(Player.Character.Position)
 
@@ -191,7 +191,7 @@ Public Class SuperPowers
     End Sub
 
     Public Sub SpawnCar()
-        If bSON Then
+        If powersOn Then
 
 
             Dim vehicle As Vehicle = GTA.World.CreateVehicle("NRG900", Player.Character.Position.Around(0))
@@ -203,7 +203,7 @@ Public Class SuperPowers
     Private Sub keyUp(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles MyBase.KeyUp
 
 
-        If bSON AndAlso e.Key = hkFusRoDah AndAlso Not Player.Character.isDead AndAlso Not Player.Character.isGettingUp AndAlso Not Player.Character.isGettingIntoAVehicle Then
+        If powersOn AndAlso e.Key = hkFusRoDah AndAlso Not Player.Character.isDead AndAlso Not Player.Character.isGettingUp AndAlso Not Player.Character.isGettingIntoAVehicle Then
 
             Dim iForcedDist As Double
             Dim v As Vehicle = Player.Character.CurrentVehicle
@@ -415,7 +415,7 @@ Public Class SuperPowers
     Private Sub general_tick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Tick
 
 
-        If bSON AndAlso Game.isKeyPressed(hkFusRoDah) AndAlso Not Player.Character.isDead AndAlso Not Player.Character.isGettingUp AndAlso Not Player.Character.isGettingIntoAVehicle Then
+        If powersOn AndAlso Game.isKeyPressed(hkFusRoDah) AndAlso Not Player.Character.isDead AndAlso Not Player.Character.isGettingUp AndAlso Not Player.Character.isGettingIntoAVehicle Then
 
             If waitTime > 0 Then
                 waitTime -= Interval
@@ -429,7 +429,7 @@ Public Class SuperPowers
 
         End If
 
-        If bSON AndAlso bSON1 AndAlso Exists(Player.Character.CurrentVehicle) Then
+        If powersOn AndAlso fireVehicleOn AndAlso Exists(Player.Character.CurrentVehicle) Then
 
             Dim pos As Vector3 = Player.Character.Position
 
@@ -465,7 +465,7 @@ Public Class SuperPowers
     End Sub
 
     Private Sub GraphicsEventHandler(ByVal sender As Object, ByVal e As GraphicsEventArgs) Handles Me.PerFrameDrawing
-        If bSON Then
+        If powersOn Then
             If (effectAlpha > 0.0F) Then
                 e.Graphics.DrawRectangle(CSng(GTA.Game.Resolution.Width / 2), CSng(GTA.Game.Resolution.Height / 2), _
                                          GTA.Game.Resolution.Width, GTA.Game.Resolution.Height, _
@@ -493,7 +493,7 @@ Public Class SuperPowers
 
 
     Private Sub Burn()
-        If bSON = True Then
+        If powersOn = True Then
 
             Dim pos As Vector3 = Player.Character.Position
 
